@@ -73,7 +73,7 @@ Public Class clsPerfCnt
             ' than an exception.
             If PerformanceCounterCategory.Exists(cate, PC_MACHINE_NAME) Then
                 If PerformanceCounterCategory.CounterExists(cnt, cate, PC_MACHINE_NAME) Then
-                    If PerformanceCounterCategory.InstanceExists(inst, cate) Then
+                    If New PerformanceCounterCategory(cate, PC_MACHINE_NAME).GetInstanceNames().Contains(inst) Then
                         rst = New PerformanceCounter(cate, cnt, inst, PC_MACHINE_NAME)
                     End If
                 End If

@@ -153,7 +153,7 @@ Public Class ssBase
     End Sub
 
     Private Sub ssBase_LostFocus(sender As Object, e As System.EventArgs) Handles Me.LostFocus
-        If (_ssm = SS_MODE.SCREEN_SAVER) Then
+        If (_ssm = SS_MODE.SCREEN_SAVER) And Not Me.Disposing Then
             Me.Close()
         End If
     End Sub
