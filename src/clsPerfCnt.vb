@@ -51,8 +51,9 @@ Public Class clsPerfCnt
             _hist.RemoveAt(0)
         End If
         If _pc IsNot Nothing Then
-            ' A rate counter's first NextValue returns 0, since it needs two readings.
-            val = _pc.NextValue()
+            ' A rate counter's first NextValue returns 0, since it needs two readings. Under Mono an
+            ' idle processor can read a little below 0, which no colour can show.
+            val = Math.Max(0.0F, _pc.NextValue())
         Else
             val = 0.0F
         End If
