@@ -34,21 +34,12 @@ Public Class DisplayTests
     <Fact>
     Public Sub TestModeDrawsABandForTheTotalAndEachProcessor()
         Dim f As New ssCPUPowerForm()
-        Dim shot As Bitmap = Nothing
-        Dim tmr As New Timer() With {.Interval = 2500}
-        AddHandler tmr.Tick, Sub()
-                                 tmr.Stop()
-                                 shot = TestScreen.Shot(New Rectangle(f.PointToScreen(Point.Empty), f.ClientSize))
-                                 f.Close()
-                             End Sub
-        tmr.Start()
+        Dim shot As Bitmap = TestScreen.RunAndShoot(f, {"ssCPUPower.exe", "/t"}, Function() New Rectangle(f.PointToScreen(Point.Empty), f.ClientSize))
 
-        Assert.Equal(0, New ssMain(f, Nothing).MainProc(2, {"ssCPUPower.exe", "/t"}))
         Dim n As Integer = Environment.ProcessorCount + 1
         For i As Integer = 0 To n - 1
             Assert.True(TestScreen.HasDrawing(shot, New Rectangle(0, shot.Height * i \ n, shot.Width, shot.Height \ n)), "band " & i)
         Next
-        tmr.Dispose()
     End Sub
 
     <Fact>

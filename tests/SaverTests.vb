@@ -32,20 +32,12 @@ Public Class SaverTests
     Public Sub PreviewDrawsInsideTheHostWindowAtItsSize()
         Dim host As New Form() With {.FormBorderStyle = FormBorderStyle.None, .StartPosition = FormStartPosition.Manual,
                                      .Location = New Point(100, 100), .Size = New Size(400, 300), .BackColor = Color.White}
-        Dim f As New ssCPUPowerForm()
-        Dim shot As Bitmap = Nothing
-        Dim tmr As New Timer() With {.Interval = 2500}
-        AddHandler tmr.Tick, Sub()
-                                 tmr.Stop()
-                                 shot = TestScreen.Shot(New Rectangle(host.PointToScreen(Point.Empty), host.ClientSize))
-                                 f.Close()
-                             End Sub
-        host.Show()
-        tmr.Start()
+        Dim shot As Bitmap
 
-        Assert.Equal(0, New ssMain(f, Nothing).MainProc(3, {"ssCPUPower.exe", "/p", host.Handle.ToString()}))
+        host.Show()
+        shot = TestScreen.RunAndShoot(New ssCPUPowerForm(), {"ssCPUPower.exe", "/p", host.Handle.ToString()},
+                                      Function() New Rectangle(host.PointToScreen(Point.Empty), host.ClientSize))
         host.Close()
-        tmr.Dispose()
         ' The saver's black covers the host to its far corner, and its bands are drawn on it.
         Assert.Equal(Color.Black.ToArgb(), shot.GetPixel(shot.Width - 2, shot.Height - 2).ToArgb())
         Assert.True(TestScreen.HasDrawing(shot, New Rectangle(Point.Empty, shot.Size)))

@@ -1,5 +1,21 @@
 Friend Module TestScreen
 
+    ' Runs the mode that argv names as the program does, takes a shot of area after 2.5 s, once
+    ' the counters have been read, and closes the saver; MainProc must return 0.
+    Function RunAndShoot(f As ssBase, argv As String(), area As Func(Of Rectangle)) As Bitmap
+        Dim bmp As Bitmap = Nothing
+        Using tmr As New Timer() With {.Interval = 2500}
+            AddHandler tmr.Tick, Sub()
+                                     tmr.Stop()
+                                     bmp = Shot(area())
+                                     f.Close()
+                                 End Sub
+            tmr.Start()
+            Assert.Equal(0, New ssMain(f, Nothing).MainProc(argv.Length, argv))
+        End Using
+        Return bmp
+    End Function
+
     ' What the screen shows inside r, as a person would see it.
     Function Shot(r As Rectangle) As Bitmap
         Dim bmp As New Bitmap(r.Width, r.Height)
