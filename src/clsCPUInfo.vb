@@ -35,7 +35,7 @@ Public Class clsCPUInfo
 
                 _pc = CreatePerformanceCounter(PC_CATEGORY_PROCESSOR, inst)
 
-                If Not _pc Is Nothing Then
+                If _pc Is Nothing Then
                     ' This instance name is the prefix plus inst, e.g. "0,3" or "0,_Total".
                     _pc = CreatePerformanceCounter(PC_CATEGORY_PROCESSOR_INFORMATION, PC_INSTANCE_PREFIX + inst)
 

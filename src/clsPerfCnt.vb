@@ -125,7 +125,8 @@ Public Class clsPerfCnt
         Get
             Dim val As Single
             Try
-                val = CSng(_ttl / _hist.Count)
+                ' An empty history reads as 0.
+                val = If(_hist.Count > 0, CSng(_ttl / _hist.Count), 0.0F)
             Catch ex As Exception
                 val = 0.0F
             End Try
