@@ -27,18 +27,17 @@ Module mdlCommon
 
         ' v must lie within 0 to 100, or FromArgb gets a component outside 0 to 255.
         If v > 50 Then
-            r = 255 - (255 * (v - 50) \ 50)
-            g = 255
+            g = 255 - (255 * (v - 50) \ 50)
+            r = 255
             b = 0
         Else
-            r = 128 + (127 * v \ 50)
-            g = (255 * v) \ 50
+            g = 128 + (127 * v \ 50)
+            r = (255 * v) \ 50
             b = 0
         End If
 
-        ' g supplies red, so v=0 gives (0,128,0), v=50 gives (255,255,0) and v=100 gives
-        ' (255,0,0).
-        Return Color.FromArgb(g, r, b)
+        ' v=0 gives (0,128,0), v=50 gives (255,255,0) and v=100 gives (255,0,0).
+        Return Color.FromArgb(r, g, b)
 
     End Function
 
