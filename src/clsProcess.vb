@@ -56,19 +56,19 @@ Public Class clsProTime
 
     ' mtd
     Public Shadows Function Create(ByVal instNum As Integer, ByVal histMax As Integer) As Boolean
-        Dim inst_ As String
+        Dim inst As String
         ' INSTANCE_TOTAL (-1) selects the "_Total" instance; other values are processor numbers.
         If instNum = INSTANCE_TOTAL Then
-            inst_ = PC_INSTANCE_TOTAL
+            inst = PC_INSTANCE_TOTAL
         Else
-            inst_ = instNum.ToString()
+            inst = instNum.ToString()
         End If
         Dim rst As Boolean
-        rst = MyBase.Create(PC_CATEGORY_PROCESSOR, inst_, PC_COUNTER_NAME, histMax)
+        rst = MyBase.Create(PC_CATEGORY_PROCESSOR, inst, PC_COUNTER_NAME, histMax)
         If Not rst Then
             ' Fallback category whose instance names carry the "0," prefix, e.g. "0,3" or
             ' "0,_Total".
-            rst = MyBase.Create(PC_CATEGORY_PROCESSOR_INFORMATION, PC_INSTANCE_PREFIX + inst_, PC_COUNTER_NAME, histMax)
+            rst = MyBase.Create(PC_CATEGORY_PROCESSOR_INFORMATION, PC_INSTANCE_PREFIX + inst, PC_COUNTER_NAME, histMax)
         End If
         Return rst
     End Function
