@@ -14,11 +14,11 @@ Public Class clsPerfCnt
 
 
     ' mtd
-    Public Function Create(ByVal cate As String, ByVal inst As String, ByVal cnt As String, ByVal histMax As Integer) As Boolean
-        If histMax < 0 Then
+    Public Function Create(ByVal cate As String, ByVal inst As String, ByVal cnt As String, ByVal histCntMax As Integer) As Boolean
+        If histCntMax < 0 Then
             _histCntMax = 0
         Else
-            _histCntMax = histMax
+            _histCntMax = histCntMax
         End If
         '
         _hist.Capacity = _histCntMax

@@ -55,7 +55,7 @@ Public Class clsProTime
     Public Const INSTANCE_TOTAL As Integer = -1
 
     ' mtd
-    Public Shadows Function Create(ByVal instNum As Integer, ByVal histMax As Integer) As Boolean
+    Public Shadows Function Create(ByVal instNum As Integer, ByVal histCntMax As Integer) As Boolean
         Dim inst As String
         ' INSTANCE_TOTAL (-1) selects the "_Total" instance; other values are processor numbers.
         If instNum = INSTANCE_TOTAL Then
@@ -64,11 +64,11 @@ Public Class clsProTime
             inst = instNum.ToString()
         End If
         Dim rst As Boolean
-        rst = MyBase.Create(PC_CATEGORY_PROCESSOR, inst, PC_COUNTER_NAME, histMax)
+        rst = MyBase.Create(PC_CATEGORY_PROCESSOR, inst, PC_COUNTER_NAME, histCntMax)
         If Not rst Then
             ' Fallback category whose instance names carry the "0," prefix, e.g. "0,3" or
             ' "0,_Total".
-            rst = MyBase.Create(PC_CATEGORY_PROCESSOR_INFORMATION, PC_INSTANCE_PREFIX + inst, PC_COUNTER_NAME, histMax)
+            rst = MyBase.Create(PC_CATEGORY_PROCESSOR_INFORMATION, PC_INSTANCE_PREFIX + inst, PC_COUNTER_NAME, histCntMax)
         End If
         Return rst
     End Function
