@@ -120,8 +120,7 @@ Public Class clsPTGra
     End Property
 
     Protected Overrides Function _getColor(ByVal v As Integer, ByVal m As Integer, ByVal br As Integer) As Color
-        Dim co As Color = clsColor.GradationGYR(v, m)
-        Return clsColor.Brightness(co, br)
+        Return clsColor.Brightness(clsColor.GradationGYR(v, m), br)
     End Function
 End Class
 
@@ -151,8 +150,7 @@ Public Class clsPTSpe
     End Property
 
     Protected Overrides Function _getColor(ByVal v As Integer, ByVal m As Integer, ByVal br As Integer) As Color
-        Dim co As Color = clsColor.GradationGYR(v, m)
-        Return clsColor.Brightness(co, br)
+        Return clsColor.Brightness(clsColor.GradationGYR(v, m), br)
     End Function
 End Class
 
@@ -190,8 +188,7 @@ Public Class clsPTVal
     End Property
 
     Protected Overrides Function _getColor(ByVal v As Integer, ByVal m As Integer, ByVal br As Integer) As Color
-        Dim co As Color = clsColor.GradationGYR(v, m)
-        Return clsColor.Brightness(co, br)
+        Return clsColor.Brightness(clsColor.GradationGYR(v, m), br)
     End Function
 
     Protected Overrides Function _format(ByVal v As Integer) As String
