@@ -157,7 +157,7 @@ End Class
 Public Class clsPTVal
     Inherits clsValue
 
-    Const BRIGHTNESS_RATE As Integer = 100
+    Const SCALE_MAX As Integer = 100
     Const DATA_UNIT As String = "%"
 
     Private _pc As clsProTime
@@ -182,8 +182,8 @@ Public Class clsPTVal
 
     Protected Overrides ReadOnly Property _scaleMax As Integer
         Get
-            ' BRIGHTNESS_RATE is 100, so values are graded as a percentage.
-            Return BRIGHTNESS_RATE
+            ' SCALE_MAX is 100, so values are graded as a percentage.
+            Return SCALE_MAX
         End Get
     End Property
 
