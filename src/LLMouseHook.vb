@@ -77,7 +77,7 @@ Public Class LLMouseHook
                 Case WM_MBUTTONDOWN
                     RaiseEvent MouseDown(Me, New MouseEventArgs(MouseButtons.Middle, 1, ms.X, ms.Y, 0))
                 Case WM_XBUTTONDOWN
-                    RaiseEvent MouseDown(Me, New MouseEventArgs(IIf((ms.mouseData >> 16) = 2, MouseButtons.XButton2, MouseButtons.XButton1), 1, ms.X, ms.Y, 0))
+                    RaiseEvent MouseDown(Me, New MouseEventArgs(If((ms.mouseData >> 16) = 2, MouseButtons.XButton2, MouseButtons.XButton1), 1, ms.X, ms.Y, 0))
                 Case WM_MOUSEWHEEL
                     ' The wheel's delta is the signed high word, e.g. 120 for one notch away from
                     ' the user.
