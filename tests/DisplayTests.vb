@@ -1,5 +1,3 @@
-Imports System.Diagnostics
-
 Public Class DisplayTests
 
     ' A meter whose value the test sets, on a 0 to 100 scale, drawn in white.
